@@ -272,11 +272,10 @@ Public Class CONVTRM3
     End Function
     Public Function CompName() As String
         Dim RES As String
-        ' The full 16-character buffer is returned untrimmed. The same string is both looked up
-        ' and written as an INI key, so trimming it changes which entries match.
+        ' The buffer is cut at the first null, as IniGet cuts the values it compares the name with.
         RES = Space(16)
         GetComputerName(RES, Len(RES))
-        CompName = RES
+        CompName = Mid(RES, 1, InStr(RES & Chr(0), Chr(0)) - 1)
         RES = ""
     End Function
     Public Function MacAddr(ByVal Estacio As String, ByVal Lan As Integer) As String
@@ -388,7 +387,7 @@ isrrorama:
         Tmp = ""
     End Sub
     Public Function RIGHT(ByVal Valor As String, ByVal Lon As Integer) As String
-        RIGHT = Mid(Valor, 1 + ((Len(Valor) - Lon - 1) And CInt(Len(Valor) >= Lon)))
+        RIGHT = Mid(Valor, 1 + ((Len(Valor) - Lon) And CInt(Len(Valor) >= Lon)))
     End Function
 
 End Class
