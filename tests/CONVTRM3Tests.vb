@@ -1,7 +1,7 @@
 ' Run inside stubs/drives.sh with an empty folder as drive C (/C), under Xvfb; each test makes its
 ' own application folders there.
 Public Class CONVTRM3Tests
-    Private Shared ReadOnly Comp As String = Environment.MachineName
+    Private Shared ReadOnly Comp As String = Left(Environment.MachineName, 15)
 
     Private Shared Function Part(Of T As Control)(ByVal F As Form, ByVal Name As String) As T
         Return CType(F.Controls(Name), T)
