@@ -6,13 +6,13 @@ Public Class CONVTRM3
 
 
     Public Declare Function GetComputerName Lib "kernel32" Alias _
-     "GetComputerNameA" (ByVal lpBuffer As String, ByVal nSize As Long) _
-      As Long
+     "GetComputerNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) _
+      As Integer
     Public Declare Function GetPrivateProfileString Lib "kernel32" Alias _
       "GetPrivateProfileStringA" (ByVal sSectionName As String, ByVal _
       sKeyName As String, ByVal sDefault As String, ByVal _
-      sReturnedString As String, ByVal lSize As Long, ByVal sFileName As _
-      String) As Long
+      sReturnedString As String, ByVal lSize As Integer, ByVal sFileName As _
+      String) As Integer
     Public Declare Function WritePrivateProfileString Lib "kernel32" _
       Alias "WritePrivateProfileStringA" (ByVal sSectionName As String, _
       ByVal sKeyName As String, ByVal sString As String, ByVal sFileName _
@@ -129,6 +129,7 @@ Public Class CONVTRM3
         Dim Nombre As Object
         Dim Nombre2 As String
 
+        If SimaList.SelectedIndex < 0 Then Exit Sub
         Nom = SimaList.Items(SimaList.SelectedIndex)
         Comp = CompName()
         ' The stored key for this computer comes first. If there is none, the MAC of the first

@@ -1,6 +1,7 @@
 /* Stand-in for the three Windows kernel32 calls that CONVTRM3.vb declares (GetComputerNameA,
    GetPrivateProfileStringA, WritePrivateProfileStringA), built as libkernel32.so beside the exe
-   off Windows. Called as the Declare lines call them: ANSI string buffers, Long as 64-bit. */
+   off Windows. Called as Windows declares them: ANSI string buffers, sizes and results of 32 bits,
+   GetComputerNameA's size through a pointer. */
 #include <ctype.h>
 #include <dirent.h>
 #include <stdint.h>
@@ -10,18 +11,25 @@
 #include <strings.h>
 #include <unistd.h>
 
-static void copy_cut(char *buf, int64_t size, const char *s)
+static void copy_cut(char *buf, uint32_t size, const char *s)
 {
-    if (size <= 0) return;
+    if (size == 0) return;
     strncpy(buf, s, size - 1);
     buf[size - 1] = 0;
 }
 
-int64_t GetComputerNameA(char *buf, int64_t size)
+/* The computer name is the host name cut to 15 characters, as a NetBIOS name is. On return *size
+   holds its length; when the buffer is too small it holds the size needed, and 0 is returned. */
+int32_t GetComputerNameA(char *buf, uint32_t *size)
 {
     char host[256] = "";
     gethostname(host, sizeof host - 1);
-    copy_cut(buf, size, host);
+    host[15] = 0;
+    if (*size <= strlen(host)) {
+        *size = strlen(host) + 1;
+        return 0;
+    }
+    *size = strlen(strcpy(buf, host));
     return 1;
 }
 
@@ -102,8 +110,8 @@ static int find_key(char **lines, int from, int to, const char *key, char *tmp, 
     return -1;
 }
 
-int64_t GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *buf,
-                                 int64_t size, const char *file)
+uint32_t GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *buf,
+                                  uint32_t size, const char *file)
 {
     char path[4096], tmp[4096];
     char **lines;
@@ -119,7 +127,7 @@ int64_t GetPrivateProfileStringA(const char *section, const char *key, const cha
     return strlen(buf);
 }
 
-int64_t WritePrivateProfileStringA(const char *section, const char *key, const char *value,
+int32_t WritePrivateProfileStringA(const char *section, const char *key, const char *value,
                                    const char *file)
 {
     char path[4096], tmp[4096], line[4096];

@@ -102,6 +102,10 @@ Public Class CONVTRM3Tests
         Directory.CreateDirectory("/C/CONV/OLD")
         File.WriteAllText("/C/CONV/OLD/PRINTER.CFG", "P")
         File.WriteAllText("/C/CONV/OLD/EXTRA.DAT", "E")
+        ' Enter with no folder selected converts nothing.
+        Using F As New CONVTRM3
+            F.SimaList_KeyPress(Part(Of ListBox)(F, "SimaList"), New KeyPressEventArgs(Chr(13)))
+        End Using
         Assert.Equal(1, Convert(Nom))
         Assert.Equal({"EXTRA.DAT", "PRINTER.CFG"}, Names("/C/CONV/TERM/3"))
         Dim Ini = File.ReadAllText("/C/CONV/SIMA.INI")
