@@ -44,8 +44,7 @@ Public Class CONVTRM3
     End Sub
     Sub SimaList_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles SimaList.MouseDoubleClick
         ' A double-click takes the same path as Enter.
-        Dim EVE2 As New KeyPressEventArgs(Chr(13))
-        SimaList_KeyPress(sender, EVE2)
+        SimaList_KeyPress(sender, New KeyPressEventArgs(Chr(13)))
     End Sub
 
     Sub SelIdioma_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles SelIdioma.KeyPress
@@ -176,8 +175,7 @@ Public Class CONVTRM3
 
             FiniNou = "TERM\" & LTrim(Str(Term)) & "\"
 
-            Dim N
-            N = DirMake(Nom & FiniNou)
+            DirMake(Nom & FiniNou)
 
             Text1.Visible = True
             ' When the old configuration is the application folder itself, only these files are
@@ -203,7 +201,7 @@ Public Class CONVTRM3
             End If
             ' These keys link computer name, then MAC or previous key, then "TERM\n\". On the next
             ' run the lookup at 214 returns the TERM\ path and conversion is refused.
-            IniSet(Nom & "Sima.ini", "Terminals", "Term" & LTrim(Str((Term))), Comp)
+            IniSet(Nom & "Sima.ini", "Terminals", "Term" & LTrim(Str(Term)), Comp)
             IniSet(Nom & "Sima.ini", "Terminals", Comp, Tmp)
             IniSet(Nom & "Sima.ini", "Terminals", Tmp, FiniNou)
 
