@@ -32,24 +32,24 @@ Public Class CONVTRM3
         SelIdioma.SelectedIndex = 0
     End Sub
     Sub SimaList_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles SimaList.KeyPress
-        ' Enter (13) runs the conversion and Escape (27) ends the program.
+        ' Enter runs the conversion and Escape ends the program.
         Select Case Asc(e.KeyChar)
-            Case 13
+            Case Keys.Enter
                 SimaList.Visible = False
                 GraDirect()
                 SimaList.Visible = True
-            Case 27
+            Case Keys.Escape
                 End
         End Select
     End Sub
     Sub SimaList_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles SimaList.MouseDoubleClick
         ' A double-click takes the same path as Enter.
-        SimaList_KeyPress(sender, New KeyPressEventArgs(Chr(13)))
+        SimaList_KeyPress(sender, New KeyPressEventArgs(Chr(Keys.Enter)))
     End Sub
 
     Sub SelIdioma_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles SelIdioma.KeyPress
         Select Case Asc(e.KeyChar)
-            Case 13
+            Case Keys.Enter
                 SelIdioma.Visible = False
                 Select Case SelIdioma.SelectedIndex
                     Case 0
@@ -65,7 +65,7 @@ Public Class CONVTRM3
                 Cicle()
                 SimaList.Visible = True
                 SimaList.Select()
-            Case 27
+            Case Keys.Escape
                 End
         End Select
     End Sub
@@ -274,7 +274,7 @@ Public Class CONVTRM3
         ' The buffer is cut at the first null, as IniGet cuts the values it compares the name with.
         RES = Space(16)
         GetComputerName(RES, Len(RES))
-        CompName = Mid(RES, 1, InStr(RES & Chr(0), Chr(0)) - 1)
+        CompName = Mid(RES, 1, InStr(RES & vbNullChar, vbNullChar) - 1)
         RES = ""
     End Function
     Public Function MacAddr(ByVal Estacio As String, ByVal Lan As Integer) As String
@@ -298,9 +298,9 @@ Public Class CONVTRM3
 
         RES = Space(1024)
         GetPrivateProfileString(Seccio, Variable, "", RES, Len(RES), Fitx)
-        ' The buffer is cut at the first null. The extra Chr(0) makes sure InStr finds one even if
+        ' The buffer is cut at the first null. The extra null makes sure InStr finds one even if
         ' the buffer is full.
-        RES = Mid(RES, 1, InStr(RES & Chr(0), Chr(0)) - 1)
+        RES = Mid(RES, 1, InStr(RES & vbNullChar, vbNullChar) - 1)
         IniGet = RES
         RES = ""
     End Function
