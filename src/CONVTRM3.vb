@@ -18,7 +18,7 @@ Public Class CONVTRM3
       ByVal sKeyName As String, ByVal sString As String, ByVal sFileName _
       As String) As Long
 
-    Sub Form1_Load(ByVal sender As Object, _
+    Sub CONVTRM3_Load(ByVal sender As Object, _
                    ByVal e As System.EventArgs) Handles MyBase.Load
         SelIdioma.Visible = True
         Text1.Visible = False
@@ -123,42 +123,42 @@ Public Class CONVTRM3
         Dim Comp As String
         Dim Term As Object
         Dim Cnt As Object
-        Dim Tmp As String
+        Dim Clau As String
         Dim FiniNou As String
         Dim Nombre As Object
-        Dim Nombre2 As String
+        Dim DirAntic As String
 
         If SimaList.SelectedIndex < 0 Then Exit Sub
         Nom = SimaList.Items(SimaList.SelectedIndex)
         Comp = CompName()
         ' The stored key for this computer comes first. If there is none, the MAC of the first
         ' active interface is used.
-        Tmp = IniGet(Nom & "Sima.ini", "Terminals", Comp)
+        Clau = IniGet(Nom & "Sima.ini", "Terminals", Comp)
 
-        If Tmp = "" Then
-            Tmp = MacAddr("", 0)
+        If Clau = "" Then
+            Clau = MacAddr("", 0)
         End If
 
-        Nombre2 = IniGet(Nom & "Sima.ini", "Terminals", Tmp)
+        DirAntic = IniGet(Nom & "Sima.ini", "Terminals", Clau)
 
-        If Nombre2 = "" Then
+        If DirAntic = "" Then
             ' With no INI entry, the TERM environment variable gives the old configuration folder.
-            Nombre2 = Environ("TERM")
-            If Nombre2 = "" Then
+            DirAntic = Environ("TERM")
+            If DirAntic = "" Then
                 MsgBox(QT("ESTE TERMINAL NO TIENE CONFIGURACION ANTIGUA EN ") & Nom)
                 Exit Sub
             End If
 
         End If
 
-        If Mid(Nombre2, 1, 5) = "TERM\" Then
+        If Mid(DirAntic, 1, 5) = "TERM\" Then
             MsgBox(QT("ESTE TERMINAL YA TIENE CONFIGURACION NUEVA EN ") & Nom)
         Else
 
             ' A value with no drive letter or leading backslash is taken as relative to the
             ' application folder. Nom always ends in a backslash.
-            If Mid(Nombre2, 2, 1) <> ":" AndAlso Mid(Nombre2, 1, 1) <> "\" Then
-                Nombre2 = Nom & Nombre2
+            If Mid(DirAntic, 2, 1) <> ":" AndAlso Mid(DirAntic, 1, 1) <> "\" Then
+                DirAntic = Nom & DirAntic
             End If
 
             Nombre = Val(IniGet(Nom & "Sima.ini", "Terminals", "MaxTerm"))
@@ -180,16 +180,16 @@ Public Class CONVTRM3
             Text1.Visible = True
             ' When the old configuration is the application folder itself, only these files are
             ' copied, not the whole folder.
-            If Nombre2 = "" Or Nombre2 = Nom Then
-                DirCopy(Nombre2 & "SIMATERM.INI", Nom & FiniNou)
-                DirCopy(Nombre2 & "JOBLSTPR.INI", Nom & FiniNou)
-                DirCopy(Nombre2 & "PRINTER.CFG", Nom & FiniNou)
-                DirCopy(Nombre2 & "SCRN.CFG", Nom & FiniNou)
-                DirCopy(Nombre2 & "FEMPRESA.CFG", Nom & FiniNou)
-                DirCopy(Nombre2 & "SYSTEM.CFG", Nom & FiniNou)
-                DirCopy(Nombre2 & "NCALRETE.CFG", Nom & FiniNou)
+            If DirAntic = "" Or DirAntic = Nom Then
+                DirCopy(DirAntic & "SIMATERM.INI", Nom & FiniNou)
+                DirCopy(DirAntic & "JOBLSTPR.INI", Nom & FiniNou)
+                DirCopy(DirAntic & "PRINTER.CFG", Nom & FiniNou)
+                DirCopy(DirAntic & "SCRN.CFG", Nom & FiniNou)
+                DirCopy(DirAntic & "FEMPRESA.CFG", Nom & FiniNou)
+                DirCopy(DirAntic & "SYSTEM.CFG", Nom & FiniNou)
+                DirCopy(DirAntic & "NCALRETE.CFG", Nom & FiniNou)
             Else
-                DirCopy(Nombre2 & "*.*", Nom & FiniNou)
+                DirCopy(DirAntic & "*.*", Nom & FiniNou)
             End If
             Text1.Visible = False
 
@@ -200,10 +200,10 @@ Public Class CONVTRM3
                 IniSet(Nom & "Sima.ini", "Terminals", "MaxTerm", LTrim(Str(Nombre)))
             End If
             ' These keys link computer name, then MAC or previous key, then "TERM\n\". On the next
-            ' run the lookup at 214 returns the TERM\ path and conversion is refused.
+            ' run the lookup of DirAntic returns the TERM\ path and conversion is refused.
             IniSet(Nom & "Sima.ini", "Terminals", "Term" & LTrim(Str(Term)), Comp)
-            IniSet(Nom & "Sima.ini", "Terminals", Comp, Tmp)
-            IniSet(Nom & "Sima.ini", "Terminals", Tmp, FiniNou)
+            IniSet(Nom & "Sima.ini", "Terminals", Comp, Clau)
+            IniSet(Nom & "Sima.ini", "Terminals", Clau, FiniNou)
 
             MsgBox(QT("COPIADA CONFIGURACION TERMINAL A ") & Nom)
         End If
@@ -327,7 +327,7 @@ Public Class CONVTRM3
             Tmp = Mid(Pth, 1, Ptr - 1)
             LastError = 0
 
-            On Error GoTo isrrorama
+            On Error GoTo MkDirError
             MkDir(Tmp)
             On Error GoTo 0
 
@@ -343,7 +343,7 @@ Public Class CONVTRM3
         DirMake = Er
         Tmp = ""
         Exit Function
-isrrorama:
+MkDirError:
         LastError = Err.Number
         Resume Next
 
